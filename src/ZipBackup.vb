@@ -1,7 +1,7 @@
 Imports System.Threading
 Imports System.IO
 Imports ICSharpCode.SharpZipLib.Zip
-Imports ICSharpCode.SharpZipLib.Checksums
+Imports ICSharpCode.SharpZipLib.Checksum
 
 ''' <summary>
 ''' Compresses a list of files into one ZIP archive on the calling thread. Between files it raises
@@ -11,8 +11,7 @@ Public Class ZipBackup
     Public ProgressBarVisible As Boolean = False
     Public ProgressBarOwner As Form = Nothing
     ''' <summary>
-    ''' Set by Cancel and never cleared. After a cancel, any later CreateZipFile on the same
-    ''' instance stops after its first file.
+    ''' Set by Cancel and cleared when CreateZipFile starts.
     ''' </summary>
     Private mCancelRequested As Boolean = False
 
@@ -77,6 +76,7 @@ Public Class ZipBackup
             ' becomes "C:\Sol\" (7 characters), and "C:\Sol\src\a.vb" is stored as "src\a.vb".
             relativePath &= CStr(Path.DirectorySeparatorChar)
         End If
+        mCancelRequested = False
         Dim ProgressForm As frmProgress
         Dim BytesProcessed As Int64 = 0          ' initialize the bytes processed member variable.
         Dim TotalFileSize As Int64 = 0
@@ -153,7 +153,7 @@ Public Class ZipBackup
                     ' written and added to the CRC.
                     BytesRead = fileStream.Read(Buffer, 0, Buffer.Length)
                     ZipObject.Write(Buffer, 0, CInt(BytesRead))  ' write the compressed data to the Zip file.
-                    objCrc32.Update(Buffer, 0, CInt(BytesRead))  ' update the CRC count based on the total bytes
+                    objCrc32.Update(New ArraySegment(Of Byte)(Buffer, 0, CInt(BytesRead)))  ' update the CRC count based on the total bytes
                     ' compressed in the most recent operation.
                     BytesProcessed += BytesRead                 ' update the total number of bytes read and compressed so far.
                 Loop

@@ -61,7 +61,7 @@ Public Class EMailAddressCollection
     End Property
 #End Region
 
-    Public Sub Remove(ByVal recip As EMailAddressTypeEnum)
+    Public Sub Remove(ByVal recip As EMailAddress)
         coll.Remove(recip)
     End Sub
 
