@@ -70,13 +70,13 @@ Public Class ZipBackup
     Public Function CreateZipFile(ByVal ZipFileName As String, _
                                   ByVal SourceFiles() As String, _
                                   ByVal relativePath As String) As Boolean
+        mCancelRequested = False
         ' make sure the relative path ends with a directory separator
         If relativePath.Length > 0 AndAlso Not relativePath.EndsWith(CStr(Path.DirectorySeparatorChar)) Then
             ' The separator is appended so the cut below drops it too. For example, "C:\Sol"
             ' becomes "C:\Sol\" (7 characters), and "C:\Sol\src\a.vb" is stored as "src\a.vb".
             relativePath &= CStr(Path.DirectorySeparatorChar)
         End If
-        mCancelRequested = False
         Dim ProgressForm As frmProgress
         Dim BytesProcessed As Int64 = 0          ' initialize the bytes processed member variable.
         Dim TotalFileSize As Int64 = 0
