@@ -91,18 +91,16 @@ Public Module Host
                 If element.Elements().Any(Function(c) c.Name.LocalName = "Link") Then linked.Add(itemFile)
             Next
         End If
-        Return ItemsUnder("", parentOf, linked)
+        ' an item that depends upon no item of the project stands at the top
+        Return ItemsUnder("", parentOf.Keys.ToLookup(Function(f) If(parentOf.ContainsKey(parentOf(f)), parentOf(f), "")), linked)
     End Function
 
-    Private Function ItemsUnder(ByVal parent As String, ByVal parentOf As Dictionary(Of String, String), ByVal linked As HashSet(Of String)) As ProjectItems
+    Private Function ItemsUnder(ByVal parent As String, ByVal children As ILookup(Of String, String), ByVal linked As HashSet(Of String)) As ProjectItems
         Dim items As New List(Of ProjectItem)
-        For Each itemFile As String In parentOf.Keys
-            ' an item that depends upon no item of the project stands at the top
-            Dim itemParent As String = If(parentOf.ContainsKey(parentOf(itemFile)), parentOf(itemFile), "")
-            If itemParent <> parent Then Continue For
+        For Each itemFile As String In children(parent)
             Dim isLink As [Property] = AutomationProxy.Make(Of [Property])("Value", linked.Contains(itemFile))
             items.Add(AutomationProxy.Make(Of ProjectItem)("Kind", PhysicalFile, "FileCount", CShort(1), "FileNames(1)", itemFile,
-                "Properties", AutomationProxy.Make(Of Properties)("Item(IsLink)", isLink), "ProjectItems", ItemsUnder(itemFile, parentOf, linked)))
+                "Properties", AutomationProxy.Make(Of Properties)("Item(IsLink)", isLink), "ProjectItems", ItemsUnder(itemFile, children, linked)))
         Next
         Return AutomationProxy.Make(Of ProjectItems)("GetEnumerator", items)
     End Function

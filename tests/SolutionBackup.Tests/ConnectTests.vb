@@ -1,6 +1,5 @@
 Imports EnvDTE
 Imports Extensibility
-Imports Microsoft.Win32
 Imports DevEnv
 
 Public Class ConnectTests
@@ -39,7 +38,7 @@ Public Class ConnectTests
             Assert.True(handled)
             Return shown
         Finally
-            Registry.CurrentUser.CreateSubKey("Software\GalroVia\SolutionBackup").DeleteValue("ArchiveFilename", False)
+            SolutionSettingsManagerTests.Key.DeleteValue("ArchiveFilename", False)
         End Try
     End Function
 

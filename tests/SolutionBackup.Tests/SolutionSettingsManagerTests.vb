@@ -2,7 +2,7 @@ Imports Microsoft.Win32
 
 Public Class SolutionSettingsManagerTests
 
-    Private Shared ReadOnly Key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\GalroVia\SolutionBackup")
+    Friend Shared ReadOnly Key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\GalroVia\SolutionBackup")
 
     <Fact>
     Public Sub ArchiveFilenameDefaultsUntilSaved()
