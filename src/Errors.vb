@@ -3,9 +3,10 @@ Imports System.Reflection
 Public Class Errors
 
     Public Shared Sub ErrorMessage(ByVal Message As String)
-        Dim RE As New frmRuntimeError
-        RE.ErrorMessage = Message
-        RE.ShowDialog()
+        Using RE As New frmRuntimeError
+            RE.ErrorMessage = Message
+            RE.ShowDialog()
+        End Using
     End Sub
 
     Public Shared Sub ErrorMessage(ByVal Format As String, ByVal ParamArray args As Object())

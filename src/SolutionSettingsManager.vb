@@ -76,7 +76,9 @@ Public Class SolutionSettingsManager
         ' A non-empty subKey reads under that subkey, creating it if absent. An empty one
         ' reads the root key.
         If subKey.Length Then
-            Return R.CreateSubKey(subKey).GetValue(name, defaultValue)
+            Using K As RegistryKey = R.CreateSubKey(subKey)
+                Return K.GetValue(name, defaultValue)
+            End Using
         Else
             Return R.GetValue(name, defaultValue)
         End If
@@ -88,7 +90,9 @@ Public Class SolutionSettingsManager
                                     ByVal value As Object, _
                                     Optional ByVal subKey As String = "")
         If subKey.Length Then
-            R.CreateSubKey(subKey).SetValue(name, value)
+            Using K As RegistryKey = R.CreateSubKey(subKey)
+                K.SetValue(name, value)
+            End Using
         Else
             R.SetValue(name, value)
         End If

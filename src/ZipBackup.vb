@@ -133,7 +133,7 @@ Public Class ZipBackup
 
                 ' create an input file stream that will be used read source file's content. Data stream pointer 
                 ' will be automatically set to point to the first byte in the file.
-                Dim fileStream As FileStream = System.IO.File.OpenRead(sourceFile)
+                Using fileStream As FileStream = System.IO.File.OpenRead(sourceFile)
 
                 ' specify the size of the buffer
                 Dim Buffer(199999) As Byte
@@ -174,8 +174,8 @@ Public Class ZipBackup
                 ' set the size for the current Zip entry.
                 ZipEntryObj.Size = fileStream.Length
 
-                ' clean up by closing the current file stream.
-                fileStream.Close()
+                ' clean up by closing the current file stream, also when a read or write throws.
+                End Using
 
                 ' check the thread's cancelled flag before continuing
                 If mCancelRequested Then Exit For
@@ -209,6 +209,11 @@ Public Class ZipBackup
         Catch E As Exception
             ' Report any exceptions back to the consumer.  
             ErrorMessage(E)
+            ' close the archive first, so its handle does not block the delete
+            Try
+                ZipObject.Close()
+            Catch
+            End Try
             ' try to delete file if already exists
             Try
                 ' The exception goes to ErrorMessage and is not rethrown, so callers see only

@@ -75,6 +75,9 @@ Public Class ZipBackupTests
         Assert.False(result)
         Assert.False(File.Exists(archive))
         Assert.Contains("FileNotFoundException", Assert.Single(shown))
+        ' Linux lets an open file be deleted, so look for a handle still open on the archive
+        Dim ls As Process = Process.Start(New ProcessStartInfo("ls", "-l /proc/" & Process.GetCurrentProcess().Id & "/fd") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Assert.DoesNotContain(archive, ls.StandardOutput.ReadToEnd())
     End Sub
 
 End Class
