@@ -44,7 +44,7 @@ End Class
 
 Public Module Host
 
-    Const PhysicalFile As String = "{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}"
+    Public Const PhysicalFile As String = "{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}"
 
     ' DevEnv.exe <path of a .sln>
     Sub Main(ByVal args() As String)
