@@ -8,7 +8,7 @@ Imports EnvDTE
 <CLSCompliant(False)> _
 Public Class SolutionItemsManager
     ' list of valid Item Kind
-    Shared VALID_ELEMENTS() As String = {"{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}", "{d183a3d8-5fd8-494b-b014-37f57b35e655}"}
+    Shared VALID_ELEMENTS() As String = {EnvDTE.Constants.vsProjectItemKindPhysicalFile, "{d183a3d8-5fd8-494b-b014-37f57b35e655}"}
 
     ' get a reference to the (active) solution
     Public Shared Function GetActiveSolution() As Solution

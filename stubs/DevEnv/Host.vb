@@ -44,8 +44,6 @@ End Class
 
 Public Module Host
 
-    Public Const PhysicalFile As String = "{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}"
-
     ' DevEnv.exe <path of a .sln>
     Sub Main(ByVal args() As String)
         Dim addIn As New SolutionBackup.Connect()
@@ -99,7 +97,7 @@ Public Module Host
         Dim items As New List(Of ProjectItem)
         For Each itemFile As String In children(parent)
             Dim isLink As [Property] = AutomationProxy.Make(Of [Property])("Value", linked.Contains(itemFile))
-            items.Add(AutomationProxy.Make(Of ProjectItem)("Kind", PhysicalFile, "FileCount", CShort(1), "FileNames(1)", itemFile,
+            items.Add(AutomationProxy.Make(Of ProjectItem)("Kind", EnvDTE.Constants.vsProjectItemKindPhysicalFile, "FileCount", CShort(1), "FileNames(1)", itemFile,
                 "Properties", AutomationProxy.Make(Of Properties)("Item(IsLink)", isLink), "ProjectItems", ItemsUnder(itemFile, children, linked)))
         Next
         Return AutomationProxy.Make(Of ProjectItems)("GetEnumerator", items)

@@ -102,7 +102,7 @@ Public Class ConnectTests
         ConnectTo(WriteSolution(folder))
         Dim projectFile As String = WriteFile(folder, "App/App.vbproj", "<Project />")
         Dim itemFile As String = WriteFile(folder, "App/Main.vb", "main")
-        Dim item As ProjectItem = AutomationProxy.Make(Of ProjectItem)("Kind", Host.PhysicalFile,
+        Dim item As ProjectItem = AutomationProxy.Make(Of ProjectItem)("Kind", EnvDTE.Constants.vsProjectItemKindPhysicalFile,
             "Properties", AutomationProxy.Make(Of Properties)("Item(IsLink)", New ArgumentException("IsLink")),
             "FileCount", CShort(1), "FileNames(1)", itemFile, "ProjectItems", Nothing)
         Dim project As Project = AutomationProxy.Make(Of Project)("FullName", New NotImplementedException(), "FileName", projectFile,
