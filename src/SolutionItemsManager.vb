@@ -99,7 +99,7 @@ Public Class SolutionItemsManager
         End If
 
         Try
-            Dim currSorcePath As String = GetActiveSolutionPath()
+            Dim currSourcePath As String = GetActiveSolutionPath()
             Dim projFullName As String = String.Empty
             Try
                 ' If FullName throws NotImplementedException, FileName is tried. If that also
@@ -125,7 +125,7 @@ Public Class SolutionItemsManager
             ' don't re-add to array special projects due to extensive search
             If IsSpecialProject(projFullName) = False Then
                 ' ignore projects not beneath the solution path
-                If projFullName.IndexOf("..\") >= 0 OrElse projFullName.ToLower.StartsWith(currSorcePath.ToLower) = False Then
+                If projFullName.IndexOf("..\") >= 0 OrElse projFullName.ToLower.StartsWith(currSourcePath.ToLower) = False Then
                     ' add to the collection of discarded projects
                     discardedProjects.Add(project)
                 Else

@@ -117,13 +117,13 @@ Public Class ZipBackup
             Dim fileName As String
             ' Entry names drop the first relativePath.Length characters without comparing them, so
             ' every source file must lie beneath relativePath.
-            Dim zipArrayLength As Int32 = relativePath.Length
+            Dim relativePathLength As Int32 = relativePath.Length
             ' Progress is raised once per file, after the whole file is written, so the reported
             ' bytes jump file by file. Cancellation is checked only between files.
             For Each sourceFile In SourceFiles
                 ' this will be the name that the ZIP utility will display for the current file.
-                If sourceFile.Length > zipArrayLength Then
-                    fileName = sourceFile.Substring(zipArrayLength)
+                If sourceFile.Length > relativePathLength Then
+                    fileName = sourceFile.Substring(relativePathLength)
                 Else
                     fileName = sourceFile
                 End If
